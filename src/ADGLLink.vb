@@ -128,7 +128,7 @@ Module ADGLLink
                     mQuery = mQuery + "left join icitemctrl" & sYearTag & " d on d.ctrlcode=c.ctrlcode "
                     mQuery = mQuery + "where (b.iscancel Is null Or b.iscancel<=0) "
                     mQuery = mQuery + "And b.brancode=" & m_brancode & " and b.vochtype='" & m_vochtype & "' and b.vochno='" & m_vochno & "' "
-                    mQuery = mQuery + "group by b.brancode,b.vochtype,b.vochno,b.vochdate,d.conscode,a.refno,a.pctrcode "
+                    mQuery = mQuery + "group by b.brancode,b.vochtype,b.vochno,b.vochdate,d.conscode,d.purccode,a.refno,a.pctrcode "
                     mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
                     If Len(Trim(mErrMessage)) <> 0 Then
                         MsgBox(mErrMessage & " - " & mQuery)
@@ -147,7 +147,7 @@ Module ADGLLink
                     mQuery = mQuery + "left join icitemctrl" & sYearTag & " d on d.ctrlcode=c.ctrlcode "
                     mQuery = mQuery + "where (b.iscancel Is null Or b.iscancel<=0) "
                     mQuery = mQuery + "And b.brancode=" & m_brancode & " and b.vochtype='" & m_vochtype & "' and b.vochno='" & m_vochno & "' "
-                    mQuery = mQuery + "group by b.brancode,b.vochtype,b.vochno,b.vochdate,d.conscode,a.refno,a.pctrcode "
+                    mQuery = mQuery + "group by b.brancode,b.vochtype,b.vochno,b.vochdate,d.conscode,d.purccode,a.refno,a.pctrcode "
                     mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
                     If Len(Trim(mErrMessage)) <> 0 Then
                         MsgBox(mErrMessage & " - " & mQuery)
@@ -183,7 +183,7 @@ Module ADGLLink
                 mQuery = mQuery + "left join icitemctrl" & sYearTag & " d on d.ctrlcode=c.ctrlcode "
                 mQuery = mQuery + "where (b.iscancel Is null Or b.iscancel<=0) "
                 mQuery = mQuery + "And b.brancode=" & m_brancode & " and b.vochtype='" & m_vochtype & "' and b.vochno='" & m_vochno & "' "
-                mQuery = mQuery + "group by b.brancode,b.vochtype,b.vochno,b.vochdate,d.conscode,a.refno,a.pctrcode "
+                mQuery = mQuery + "group by b.brancode,b.vochtype,b.vochno,b.vochdate,d.conscode,d.purccode,a.refno,a.pctrcode "
                 mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
                 If Len(Trim(mErrMessage)) <> 0 Then
                     MsgBox(mErrMessage & " - " & mQuery)
@@ -869,7 +869,7 @@ Module ADGLLink
                 mQuery = mQuery + "From HRTran b "
                 mQuery = mQuery + "where (b.iscancel Is null Or b.iscancel<=0) "
                 mQuery = mQuery + "And b.brancode=" & m_brancode & " and b.vochtype='" & m_vochtype & "' and b.vochno='" & m_vochno & "' "
-                mQuery = mQuery + "group by b.brancode,b.vochtype,b.vochno,b.vochdate,b.empcode,b.corrcode,b.remarks,b.cheqno "
+                mQuery = mQuery + "group by b.brancode,b.vochtype,b.vochno,b.vochdate,b.empcode,b.corrcode,b.remarks,b.bremarks,b.cheqno "
                 mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
                 If Len(Trim(mErrMessage)) <> 0 Then
                     MsgBox(mErrMessage & " - " & mQuery)
@@ -892,7 +892,7 @@ Module ADGLLink
                 mQuery = mQuery + "From HRTran b "
                 mQuery = mQuery + "where (b.iscancel Is null Or b.iscancel<=0) "
                 mQuery = mQuery + "And b.brancode=" & m_brancode & " and b.vochtype='" & m_vochtype & "' and b.vochno='" & m_vochno & "' "
-                mQuery = mQuery + "group by b.brancode,b.vochtype,b.vochno,b.vochdate,b.empcode,b.corrcode,b.remarks,b.cheqno "
+                mQuery = mQuery + "group by b.brancode,b.vochtype,b.vochno,b.vochdate,b.empcode,b.corrcode,b.remarks,b.bremarks,b.cheqno "
                 mErrMessage = exec_sql(dsnCompType, dsnCompStr, mQuery)
                 If Len(Trim(mErrMessage)) <> 0 Then
                     MsgBox(mErrMessage & " - " & mQuery)

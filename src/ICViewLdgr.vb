@@ -622,6 +622,13 @@ Public Class ICViewLdgr
             MsgBox("No Data Exist to Export!")
             Exit Sub
         End If
+        ' Excel opens the HTML table of the preview when it is saved as .xls.
+        Dim dlgSave As New SaveFileDialog
+        dlgSave.Filter = "Excel Files (*.xls)|*.xls"
+        dlgSave.DefaultExt = "xls"
+        If dlgSave.ShowDialog() = DialogResult.OK Then
+            File.WriteAllText(dlgSave.FileName, ConvertToHtmlFile())
+        End If
     End Sub
     Private Sub ExitToolStripMenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitToolStripMenuItem2.Click
         Me.Close()
