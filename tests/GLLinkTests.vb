@@ -28,7 +28,7 @@ Public Class GLLinkTests
     ''' The voucher's live link rows after GenrGLLink.
     ''' </summary>
     Private Function Links(ByVal vochtype As String) As List(Of String)
-        GenrGLLink(1, vochtype, "V1")
+        Assert.Empty(Messages(Sub() GenrGLLink(1, vochtype, "V1")))
         Return Lines("select tranno,dracctcode,cracctcode,dramount,cramount,drremarks,crremarks,drremarksm,refno from gltranlink where vochtype=? and vochno=? and iscancel=0 order by tranno,dracctcode", vochtype, "V1")
     End Function
 

@@ -144,6 +144,11 @@ Public Class LedgerTests
         Assert.Equal("Copper wire", frm.itemcdfm_desc.Text)
         frm.itemcdfm.Text = "B2"
         Assert.Equal("Copper wire", frm.itemcdfm_desc.Text)
+        frm.itemcdfm.Text = "A100"
+        frm.itemcdfm.Focus()
+        Exec("update icitems set itemdesc=? where itemcode=?", "Steel pipe 2in", "A100")
+        frm.locacode.Focus()
+        Assert.Equal("Steel pipe 2in", frm.itemcdfm_desc.Text)
     End Sub
 
     <Fact>
