@@ -2,15 +2,7 @@
 ''' GenrGLLink and RemoveGLLink on voucher V1 of branch 1, one family of types at a time.
 ''' </summary>
 Public Class GLLinkTests
-    Implements IDisposable
-
-    Public Sub New()
-        Setup()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        CloseAll()
-    End Sub
+    Inherits SeededTest
 
     ''' <summary>
     ''' Voucher V1: its header and item lines (A100, then B200), each line given as net amount,

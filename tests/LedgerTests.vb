@@ -2,15 +2,7 @@
 ''' The stock ledger window's jobs, driven through its controls.
 ''' </summary>
 Public Class LedgerTests
-    Implements IDisposable
-
-    Public Sub New()
-        Setup()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        CloseAll()
-    End Sub
+    Inherits SeededTest
 
     <Fact>
     Public Sub ShowListsTheItemLedgerWithRunningBalanceAndTotals()

@@ -2,15 +2,7 @@
 ''' ReCalc-Valuation: the weighted average cost written back to ictran and the GL links rebuilt.
 ''' </summary>
 Public Class RecalcTests
-    Implements IDisposable
-
-    Public Sub New()
-        Setup()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        CloseAll()
-    End Sub
+    Inherits SeededTest
 
     Private Function Recalc(ByVal itemcode As String) As List(Of String)
         Dim frm As ICViewLdgr = OpenLedger()

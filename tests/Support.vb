@@ -144,3 +144,18 @@ Public Module Support
         Next
     End Sub
 End Module
+
+''' <summary>
+''' Each test starts on the seeded database and closes the windows it left open.
+''' </summary>
+Public MustInherit Class SeededTest
+    Implements IDisposable
+
+    Protected Sub New()
+        Setup()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CloseAll()
+    End Sub
+End Class
