@@ -46,7 +46,6 @@ Module ModCommon
     Public Sub LoadSettings()
         Dim cfg As System.Collections.Specialized.NameValueCollection
         cfg = System.Configuration.ConfigurationManager.AppSettings
-        dsnCompType = "ODBC"
         dsnCompStr = cfg("ConnectionString")
         sYearTag = cfg("YearTag") & ""
         sCompName = cfg("CompanyName")
