@@ -156,10 +156,10 @@ Public Class ICViewLdgr
             i = DateDiff(DateInterval.Day, mdateFm, Now)
             i += 1
             If i > sReportLimitDays Then
-                ' When the range is too far back, the from-date moves to limit days before now and
-                ' the to-date to 30 days after that. Nothing is shown until the user presses Show
-                ' again.
-                mdateFm = CDate(Now).AddDays(sReportLimitDays * -1)
+                ' When the range is too far back, the from-date moves to the earliest day the limit
+                ' allows, limit - 1 days before now, and the to-date to 30 days after that. Nothing
+                ' is shown until the user presses Show again.
+                mdateFm = CDate(Now).AddDays((sReportLimitDays - 1) * -1)
                 mdateto = DateAdd(DateInterval.Day, 30, mdateFm)
                 MsgBox("Please dont use date beyond { " & Format(mdateFm, sDtFormatMMM) & " } ")
                 datefm.Value = mdateFm
@@ -607,6 +607,7 @@ Public Class ICViewLdgr
         With FrmBrowser
             .WebBrowser1.DocumentText = sHtmlData
             .ShowDialog()
+            .Dispose()
         End With
     End Sub
     Private Sub cmdClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExt.Click
@@ -684,9 +685,9 @@ Public Class ICViewLdgr
             Exit Sub
         End If
         Me.Cursor = Cursors.AppStarting
-        ' These are the shared period dates also read by ShowLedger. After this runs, the refresh
-        ' at the end shows year start to today, even though the date pickers still show the user's
-        ' range.
+        ' These are the shared period dates also read by ShowLedger and the report header. After
+        ' this runs, the refresh at the end shows year start to today, even though the date pickers
+        ' still show the user's range.
         mdateFm = CDate(Format(sYearFrom, sDTDefaultFMT).ToString)
         mdateto = CDate(Format(Now, sDTDefaultFMT).ToString)
         Dim avgqty As Decimal
@@ -707,7 +708,7 @@ Public Class ICViewLdgr
             dtQuery = ""
             ' The item's propcostrate is the last fallback rate when no non-zero average has been
             ' reached yet.
-            dtQuery = "select isnull(propcostrate,0) as propcostrate from icitems where itemcode='" & SqlText(mitemcode) & "' "
+            dtQuery = "select isnull(propcostrate,0) as propcostrate from icitems" & sYearTag & " where itemcode='" & SqlText(mitemcode) & "' "
             mitemrate = Val(getitem(dsnCompType, dsnCompStr, dtQuery))
             avgqty = 0.00 : avgamt = 0.00
             mQuery = "select COUNT(*) as cnt "
@@ -1014,16 +1015,18 @@ Public Class ICViewLdgr
             End If
             Application.DoEvents()
         Next i
-        ' Vouchers are found again through a costdate that contains today's date. mitemcode still
-        ' holds the last item processed by the loop, and only its vouchers get their GL links
-        ' regenerated.
-        mQuery = "select distinct brancode,vochtype,vochno from ictran" & sYearTag & " where costdate like '%" & Format(Now, sDtQuery) & "%' "
-        mQuery = mQuery & "and itemcode='" & SqlText(mitemcode) & "' "
-        mQuery = mQuery & "order by brancode,vochtype,vochno "
-        dtable = getdata(dsnCompType, dsnCompStr, mQuery)
-        For i = 0 To dtable.Rows.Count - 1
-            GenrGLLink(dtable.Rows(i).Item("brancode"), dtable.Rows(i).Item("vochtype"), dtable.Rows(i).Item("vochno"))
-        Next
+        ' Vouchers are found again through a costdate that contains today's date, item by item, so
+        ' every item processed by the loop gets its vouchers' GL links regenerated.
+        For micnt = 0 To dtatble.Rows.Count - 1
+            mitemcode = dtatble.Rows(micnt).Item("itemcode")
+            mQuery = "select distinct brancode,vochtype,vochno from ictran" & sYearTag & " where costdate like '%" & Format(Now, sDtQuery) & "%' "
+            mQuery = mQuery & "and itemcode='" & SqlText(mitemcode) & "' "
+            mQuery = mQuery & "order by brancode,vochtype,vochno "
+            dtable = getdata(dsnCompType, dsnCompStr, mQuery)
+            For i = 0 To dtable.Rows.Count - 1
+                GenrGLLink(dtable.Rows(i).Item("brancode"), dtable.Rows(i).Item("vochtype"), dtable.Rows(i).Item("vochno"))
+            Next
+        Next micnt
         Me.Cursor = Cursors.Default
         MsgBox("Recalcualte Done...!")
         ShowLedger()
@@ -1065,7 +1068,7 @@ Public Class ICViewLdgr
         sh.Append("<br />")
         sh.Append("<center><h1>" & scompnameprint & "</center></h1>")
         sh.Append("<center><h3>Stock Ledger</center></h3>")
-        sh.Append("<center><h3>For the Period : " & Format(datefm.Value, sDTDefaultFMT) & " - " & Format(dateto.Value, sDTDefaultFMT) & "</center></h3>")
+        sh.Append("<center><h3>For the Period : " & Format(mdateFm, sDTDefaultFMT) & " - " & Format(mdateto, sDTDefaultFMT) & "</center></h3>")
         sh.Append("<br />")
         sh.Append("<center><h3>Item : " & itemcdfm.Text & " - " & itemcdfm_desc.Text & "</center></h3>")
         sh.Append("<br />")
@@ -1148,8 +1151,12 @@ Public Class ICViewLdgr
         sh.Append("<td align='left' valign='top' style='border: solid 1px blue;'>")
         sh.Append(ttrdr.Text)
         sh.Append("</td>")
+        sh.Append("<td align='left' valign='top' style='border: solid 1px blue;'>")
+        sh.Append("</td>")
         sh.Append("<td align='center' valign='top' style='border: solid 1px black;'>")
         sh.Append(ttrcr.Text)
+        sh.Append("</td>")
+        sh.Append("<td align='left' valign='top' style='border: solid 1px blue;'>")
         sh.Append("</td>")
         sh.Append("<td align='right' valign='top' style='border: solid 1px black;'>")
         sh.Append(tclose.Text)

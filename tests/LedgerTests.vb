@@ -64,8 +64,8 @@ Public Class LedgerTests
         Assert.Empty(Messages(Sub() frm.cmdShowReport.PerformClick()))
         frm.datefm.Value = Today.AddDays(-30)
         Dim texts As List(Of String) = Messages(Sub() frm.cmdShowReport.PerformClick())
-        Assert.Equal({"Please dont use date beyond { " & Format(Today.AddDays(-30), sDtFormatMMM) & " } "}, texts)
-        Assert.Equal({Today.AddDays(-30), Today}, {frm.datefm.Value.Date, frm.dateto.Value.Date})
+        Assert.Equal({"Please dont use date beyond { " & Format(Today.AddDays(-29), sDtFormatMMM) & " } "}, texts)
+        Assert.Equal({Today.AddDays(-29), Today.AddDays(1)}, {frm.datefm.Value.Date, frm.dateto.Value.Date})
     End Sub
 
     <Fact>
@@ -213,19 +213,13 @@ Public Class LedgerTests
         Assert.Equal({"No Data Exist to Export!"}, Messages(Sub() frm.CompanyProfileToolStripMenuItem.PerformClick()))
         frm.itemcdfm.Text = "A100"
         frm.cmdShowReport.PerformClick()
-        Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "ledger.xls")
-        IO.File.Delete(path)
-        Dialogs(Sub() frm.CompanyProfileToolStripMenuItem.PerformClick(), Sub(f) f.Controls.OfType(Of Button).First(Function(b) b.Text = "Cancel").PerformClick())
-        Assert.False(IO.File.Exists(path))
-        Dialogs(Sub() frm.CompanyProfileToolStripMenuItem.PerformClick(),
-                Sub(f)
-                    f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = path
-                    f.Controls.OfType(Of Button).First(Function(b) b.Text = "Save").PerformClick()
-                End Sub)
-        Dim html As String = IO.File.ReadAllText(path)
+        Assert.Null(Export(frm, "Cancel"))
+        Dim html As String = Export(frm)
         Assert.Contains("Item : A100 - Steel pipe", html)
         Assert.Contains(">P2</td>", html)
-        Assert.Contains("style='border: solid 1px black;'>14</td>", html)
+        Dim totals As String = html.Substring(html.LastIndexOf("<tr"))
+        Assert.Equal({"Total : ", "", "", "", "", "17", "", "3", "", "14"},
+                     Text.RegularExpressions.Regex.Matches(totals, ">([^<]*)</td>").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value))
     End Sub
 
     <Fact>

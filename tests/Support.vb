@@ -110,6 +110,21 @@ Public Module Support
     End Sub
 
     ''' <summary>
+    ''' Saves the ledger through File > Export to Excel, answering the file dialog with reply, and
+    ''' returns the file's HTML, or Nothing when no file was written.
+    ''' </summary>
+    Public Function Export(ByVal frm As ICViewLdgr, Optional ByVal reply As String = "Save") As String
+        Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "ledger.xls")
+        IO.File.Delete(path)
+        Dialogs(Sub() frm.CompanyProfileToolStripMenuItem.PerformClick(),
+                Sub(f)
+                    f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = path
+                    f.Controls.OfType(Of Button).First(Function(b) b.Text = reply).PerformClick()
+                End Sub)
+        Return If(IO.File.Exists(path), IO.File.ReadAllText(path), Nothing)
+    End Function
+
+    ''' <summary>
     ''' Runs action, answers each message box with the button captioned reply (else its first)
     ''' and returns the messages.
     ''' </summary>
