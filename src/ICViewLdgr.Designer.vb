@@ -29,8 +29,8 @@ Partial Class ICViewLdgr
         Me.Label3 = New System.Windows.Forms.Label
         Me.tclose = New System.Windows.Forms.TextBox
         Me.MenuStrip = New System.Windows.Forms.MenuStrip
-        Me.GeneralLedgerToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.CompanyProfileToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.FileToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.ExportToExcelToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.ToolStripSeparator8 = New System.Windows.Forms.ToolStripSeparator
         Me.ExitToolStripMenuItem2 = New System.Windows.Forms.ToolStripMenuItem
         Me.ExitToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
@@ -45,8 +45,8 @@ Partial Class ICViewLdgr
         Me.BranDefault = New System.Windows.Forms.Button
         Me.BranAll = New System.Windows.Forms.Button
         Me.Label4 = New System.Windows.Forms.Label
-        Me.RadioButton2 = New System.Windows.Forms.RadioButton
-        Me.RadioButton1 = New System.Windows.Forms.RadioButton
+        Me.AsPerDespatches = New System.Windows.Forms.RadioButton
+        Me.AsPerSales = New System.Windows.Forms.RadioButton
         Me.BLast = New System.Windows.Forms.Button
         Me.BFirst = New System.Windows.Forms.Button
         Me.BForward = New System.Windows.Forms.Button
@@ -148,7 +148,7 @@ Partial Class ICViewLdgr
         'MenuStrip
         '
         Me.MenuStrip.BackColor = System.Drawing.Color.Lavender
-        Me.MenuStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.GeneralLedgerToolStripMenuItem, Me.ExitToolStripMenuItem})
+        Me.MenuStrip.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.FileToolStripMenuItem, Me.ExitToolStripMenuItem})
         Me.MenuStrip.Location = New System.Drawing.Point(0, 0)
         Me.MenuStrip.Name = "MenuStrip"
         Me.MenuStrip.Padding = New System.Windows.Forms.Padding(9, 3, 0, 3)
@@ -156,18 +156,18 @@ Partial Class ICViewLdgr
         Me.MenuStrip.TabIndex = 314
         Me.MenuStrip.Text = "MenuStrip"
         '
-        'GeneralLedgerToolStripMenuItem
+        'FileToolStripMenuItem
         '
-        Me.GeneralLedgerToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.CompanyProfileToolStripMenuItem, Me.ToolStripSeparator8, Me.ExitToolStripMenuItem2})
-        Me.GeneralLedgerToolStripMenuItem.Name = "GeneralLedgerToolStripMenuItem"
-        Me.GeneralLedgerToolStripMenuItem.Size = New System.Drawing.Size(50, 29)
-        Me.GeneralLedgerToolStripMenuItem.Text = "&File"
+        Me.FileToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ExportToExcelToolStripMenuItem, Me.ToolStripSeparator8, Me.ExitToolStripMenuItem2})
+        Me.FileToolStripMenuItem.Name = "FileToolStripMenuItem"
+        Me.FileToolStripMenuItem.Size = New System.Drawing.Size(50, 29)
+        Me.FileToolStripMenuItem.Text = "&File"
         '
-        'CompanyProfileToolStripMenuItem
+        'ExportToExcelToolStripMenuItem
         '
-        Me.CompanyProfileToolStripMenuItem.Name = "CompanyProfileToolStripMenuItem"
-        Me.CompanyProfileToolStripMenuItem.Size = New System.Drawing.Size(200, 30)
-        Me.CompanyProfileToolStripMenuItem.Text = "Export to Excel"
+        Me.ExportToExcelToolStripMenuItem.Name = "ExportToExcelToolStripMenuItem"
+        Me.ExportToExcelToolStripMenuItem.Size = New System.Drawing.Size(200, 30)
+        Me.ExportToExcelToolStripMenuItem.Text = "Export to Excel"
         '
         'ToolStripSeparator8
         '
@@ -249,8 +249,8 @@ Partial Class ICViewLdgr
         Me.PanelAcct.Controls.Add(Me.BranDefault)
         Me.PanelAcct.Controls.Add(Me.BranAll)
         Me.PanelAcct.Controls.Add(Me.Label4)
-        Me.PanelAcct.Controls.Add(Me.RadioButton2)
-        Me.PanelAcct.Controls.Add(Me.RadioButton1)
+        Me.PanelAcct.Controls.Add(Me.AsPerDespatches)
+        Me.PanelAcct.Controls.Add(Me.AsPerSales)
         Me.PanelAcct.Controls.Add(Me.BLast)
         Me.PanelAcct.Controls.Add(Me.BFirst)
         Me.PanelAcct.Controls.Add(Me.BForward)
@@ -319,29 +319,29 @@ Partial Class ICViewLdgr
         Me.Label4.TabIndex = 448
         Me.Label4.Text = "Stock Method :"
         '
-        'RadioButton2
+        'AsPerDespatches
         '
-        Me.RadioButton2.AutoSize = True
-        Me.RadioButton2.Location = New System.Drawing.Point(1112, 98)
-        Me.RadioButton2.Margin = New System.Windows.Forms.Padding(4, 5, 4, 5)
-        Me.RadioButton2.Name = "RadioButton2"
-        Me.RadioButton2.Size = New System.Drawing.Size(171, 24)
-        Me.RadioButton2.TabIndex = 447
-        Me.RadioButton2.Text = "As Per Despatches"
-        Me.RadioButton2.UseVisualStyleBackColor = True
+        Me.AsPerDespatches.AutoSize = True
+        Me.AsPerDespatches.Location = New System.Drawing.Point(1112, 98)
+        Me.AsPerDespatches.Margin = New System.Windows.Forms.Padding(4, 5, 4, 5)
+        Me.AsPerDespatches.Name = "AsPerDespatches"
+        Me.AsPerDespatches.Size = New System.Drawing.Size(171, 24)
+        Me.AsPerDespatches.TabIndex = 447
+        Me.AsPerDespatches.Text = "As Per Despatches"
+        Me.AsPerDespatches.UseVisualStyleBackColor = True
         '
-        'RadioButton1
+        'AsPerSales
         '
-        Me.RadioButton1.AutoSize = True
-        Me.RadioButton1.Checked = True
-        Me.RadioButton1.Location = New System.Drawing.Point(1112, 63)
-        Me.RadioButton1.Margin = New System.Windows.Forms.Padding(4, 5, 4, 5)
-        Me.RadioButton1.Name = "RadioButton1"
-        Me.RadioButton1.Size = New System.Drawing.Size(125, 24)
-        Me.RadioButton1.TabIndex = 446
-        Me.RadioButton1.TabStop = True
-        Me.RadioButton1.Text = "As Per Sales"
-        Me.RadioButton1.UseVisualStyleBackColor = True
+        Me.AsPerSales.AutoSize = True
+        Me.AsPerSales.Checked = True
+        Me.AsPerSales.Location = New System.Drawing.Point(1112, 63)
+        Me.AsPerSales.Margin = New System.Windows.Forms.Padding(4, 5, 4, 5)
+        Me.AsPerSales.Name = "AsPerSales"
+        Me.AsPerSales.Size = New System.Drawing.Size(125, 24)
+        Me.AsPerSales.TabIndex = 446
+        Me.AsPerSales.TabStop = True
+        Me.AsPerSales.Text = "As Per Sales"
+        Me.AsPerSales.UseVisualStyleBackColor = True
         '
         'BLast
         '
@@ -571,8 +571,8 @@ Partial Class ICViewLdgr
     Friend WithEvents Label3 As System.Windows.Forms.Label
     Friend WithEvents tclose As System.Windows.Forms.TextBox
     Friend WithEvents MenuStrip As System.Windows.Forms.MenuStrip
-    Friend WithEvents GeneralLedgerToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents CompanyProfileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ExportToExcelToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ToolStripSeparator8 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents ExitToolStripMenuItem2 As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ExitToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
@@ -597,8 +597,8 @@ Partial Class ICViewLdgr
     Friend WithEvents Label5 As System.Windows.Forms.Label
     Friend WithEvents itemcdfm As System.Windows.Forms.TextBox
     Friend WithEvents Label4 As System.Windows.Forms.Label
-    Friend WithEvents RadioButton2 As System.Windows.Forms.RadioButton
-    Friend WithEvents RadioButton1 As System.Windows.Forms.RadioButton
+    Friend WithEvents AsPerDespatches As System.Windows.Forms.RadioButton
+    Friend WithEvents AsPerSales As System.Windows.Forms.RadioButton
     Friend WithEvents BranDefault As System.Windows.Forms.Button
     Friend WithEvents BranAll As System.Windows.Forms.Button
     Friend WithEvents cmdRecalc As System.Windows.Forms.Button

@@ -47,7 +47,7 @@ Public Class ICViewLdgr
     ''' Sets the caption and access flags, restores the last used dates, fills the branch list and
     ''' shows a linked item straight away.
     ''' </summary>
-    Private Sub GLGenldgr_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ICViewLdgr_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim i As Integer
         Dim objFile As FileVersionInfo
         Dim ProductVersion As String
@@ -245,7 +245,7 @@ Public Class ICViewLdgr
         ' Opening quantity and value are net figures, abs(qty) * drcrsign summed, and both sit in
         ' the In columns. Example: 10 received and 4 issued before the period give opening In-Qty
         ' 6.
-        If RadioButton1.Checked = True Then
+        If AsPerSales.Checked = True Then
             mQuery = mQuery & "sum(abs(isnull(a.qty,0))*a.drcrsign) as drqty,"
         Else
             ' In despatch mode, SLS and CSL rows use qtydsp instead of qty, and their value
@@ -253,7 +253,7 @@ Public Class ICViewLdgr
             mQuery = mQuery & "sum((case a.vochtype when 'SLS' then abs(a.qtydsp) "
             mQuery = mQuery & "when 'CSL' then abs(a.qtydsp) else abs(isnull(a.qty,0)) end)*a.drcrsign) as drqty,"
         End If
-        If RadioButton1.Checked = True Then
+        If AsPerSales.Checked = True Then
             mQuery = mQuery & "sum(abs(isnull(a.costamnt,0))*a.drcrsign) as dramnt,"
         Else
             mQuery = mQuery & "sum((case a.vochtype when 'SLS' then abs(a.qtydsp)*a.costrate "
@@ -284,13 +284,13 @@ Public Class ICViewLdgr
         'As Transaction 
         mQuery = mQuery & "select a.brancode,a.locacode,c.locadesc,1 as seqno,"
         mQuery = mQuery & "a.vochdate,a.vochtype,a.vochno,"
-        If RadioButton1.Checked = True Then
+        If AsPerSales.Checked = True Then
             mQuery = mQuery & "(abs(isnull(a.qty,0))),"
         Else
             mQuery = mQuery & "((case a.vochtype when 'SLS' then abs(a.qtydsp) "
             mQuery = mQuery & "when 'CSL' then abs(a.qtydsp) else abs(isnull(a.qty,0)) end)),"
         End If
-        If RadioButton1.Checked = True Then
+        If AsPerSales.Checked = True Then
             mQuery = mQuery & "(abs(isnull(a.costamnt,0))),"
         Else
             mQuery = mQuery & "((case a.vochtype when 'SLS' then abs(a.qtydsp)*a.costrate "
@@ -313,13 +313,13 @@ Public Class ICViewLdgr
         mQuery = mQuery & "union all "
         mQuery = mQuery & "select a.brancode,a.locacode,c.locadesc,2 as seqno,"
         mQuery = mQuery & "a.vochdate,a.vochtype,a.vochno,0,0,"
-        If RadioButton1.Checked = True Then
+        If AsPerSales.Checked = True Then
             mQuery = mQuery & "(abs(isnull(a.qty,0))),"
         Else
             mQuery = mQuery & "((case a.vochtype when 'SLS' then abs(a.qtydsp) "
             mQuery = mQuery & "when 'CSL' then abs(a.qtydsp) else abs(isnull(a.qty,0)) end)),"
         End If
-        If RadioButton1.Checked = True Then
+        If AsPerSales.Checked = True Then
             mQuery = mQuery & "(abs(isnull(a.costamnt,0))),"
         Else
             mQuery = mQuery & "((case a.vochtype when 'SLS' then abs(a.qtydsp)*a.costrate "
@@ -613,12 +613,12 @@ Public Class ICViewLdgr
     Private Sub cmdClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdExt.Click
         Me.Close()
     End Sub
-    Private Sub GenLedgr_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+    Private Sub ICViewLdgr_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
         Me.Cursor = Cursors.Default
     End Sub
     Private Sub itemcdfm_desc_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
     End Sub
-    Private Sub CompanyProfileToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CompanyProfileToolStripMenuItem.Click
+    Private Sub CompanyProfileToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExportToExcelToolStripMenuItem.Click
         If DataGridView1.Rows.Count <= 0 Then
             MsgBox("No Data Exist to Export!")
             Exit Sub

@@ -101,7 +101,7 @@ Public Class LedgerTests
     Public Sub DespatchMethodCountsDespatchedQuantity()
         Dim frm As ICViewLdgr = OpenLedger()
         frm.itemcdfm.Text = "A100"
-        frm.RadioButton2.Checked = True
+        frm.AsPerDespatches.Checked = True
         frm.cmdShowReport.PerformClick()
         Assert.Equal("SLS S1 0 2 13 144 11.0769", Ledger(frm)(2))
     End Sub
@@ -210,7 +210,7 @@ Public Class LedgerTests
     <Fact>
     Public Sub ExportWritesTheLedgerToAnExcelFile()
         Dim frm As ICViewLdgr = OpenLedger()
-        Assert.Equal({"No Data Exist to Export!"}, Messages(Sub() frm.CompanyProfileToolStripMenuItem.PerformClick()))
+        Assert.Equal({"No Data Exist to Export!"}, Messages(Sub() frm.ExportToExcelToolStripMenuItem.PerformClick()))
         frm.itemcdfm.Text = "A100"
         frm.cmdShowReport.PerformClick()
         Assert.Null(Export(frm, "Cancel"))

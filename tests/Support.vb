@@ -116,7 +116,7 @@ Public Module Support
     Public Function Export(ByVal frm As ICViewLdgr, Optional ByVal reply As String = "Save") As String
         Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "ledger.xls")
         IO.File.Delete(path)
-        Dialogs(Sub() frm.CompanyProfileToolStripMenuItem.PerformClick(),
+        Dialogs(Sub() frm.ExportToExcelToolStripMenuItem.PerformClick(),
                 Sub(f)
                     f.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = path
                     f.Controls.OfType(Of Button).First(Function(b) b.Text = reply).PerformClick()
