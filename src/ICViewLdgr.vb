@@ -20,20 +20,20 @@ Public Class ICViewLdgr
     ''' type name, so derived control types fall through to normal handling.
     ''' </summary>
     Protected Overloads Overrides Function ProcessCmdKey(ByRef msg As System.Windows.Forms.Message, ByVal keyData As System.Windows.Forms.Keys) As Boolean
-        Dim mbuttonclk As System.Windows.Forms.Keys
+        Dim mkeycode As System.Windows.Forms.Keys
         ' The key comes from WParam, which carries no modifier bits, so Shift+Enter or Ctrl+Enter
         ' also moves focus.
-        mbuttonclk = CType(msg.WParam.ToInt32(), System.Windows.Forms.Keys)
-        Select Case mbuttonclk
+        mkeycode = CType(msg.WParam.ToInt32(), System.Windows.Forms.Keys)
+        Select Case mkeycode
             Case Windows.Forms.Keys.Enter
-                Dim tmpstr As String = Me.ActiveControl.GetType().Name.Trim.ToString.ToUpper
-                If tmpstr = "TextBox".ToUpper Then
+                Dim mctrltype As String = Me.ActiveControl.GetType().Name.Trim.ToString.ToUpper
+                If mctrltype = "TextBox".ToUpper Then
                     SendKeys.Send("{tab}")
                     Return True
-                ElseIf tmpstr = "ComboBox".ToUpper Then
+                ElseIf mctrltype = "ComboBox".ToUpper Then
                     SendKeys.Send("{tab}")
                     Return True
-                ElseIf tmpstr = "DateTimePicker".ToUpper Then
+                ElseIf mctrltype = "DateTimePicker".ToUpper Then
                     SendKeys.Send("{tab}")
                     Return True
                 Else
@@ -107,12 +107,12 @@ Public Class ICViewLdgr
     Private Sub h_itemcdfm_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles h_itemcdfm.Click
         itemcdfm.Text = HelpShow("itemcode", Me.Name, itemcdfm.Text, "itemcode", sBranCode, "")
         itemcdfm_desc.Text = ""
-        Dim dtTable As DataTable
-        dtTable = GetItems(itemcdfm.Text)
-        If dtTable.Rows.Count > 0 Then
-            If IsDBNull(dtTable.Rows(0).Item("itemdesc")) Then
+        Dim dtable As DataTable
+        dtable = GetItems(itemcdfm.Text)
+        If dtable.Rows.Count > 0 Then
+            If IsDBNull(dtable.Rows(0).Item("itemdesc")) Then
             Else
-                itemcdfm_desc.Text = Trim(dtTable.Rows(0).Item("itemdesc"))
+                itemcdfm_desc.Text = Trim(dtable.Rows(0).Item("itemdesc"))
             End If
         End If
         itemcdfm.Focus()
