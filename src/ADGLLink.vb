@@ -4,16 +4,8 @@
 ''' </summary>
 Module ADGLLink
     Dim mQuery As String
-    Dim mstrPass As String
-    Dim mvochtype, mvochno As String
     Dim mtranno As Integer = 0
-    Dim mconsshare As Double = 0
-    Dim mincmamnt As Double = 0
-    Dim mshareamnt As Double = 0
-    Dim msharecode As String = ""
-    Dim tservchgs As Double = 0
-    Dim mincmcode As String = ""
-    Dim mcliniccode, mErrMessage As String
+    Dim mErrMessage As String
 
     ''' <summary>
     ''' Flags a voucher's rows in gltran and gltranlink with iscancel=1 without deleting or

@@ -5,7 +5,6 @@ Imports System.IO
 Public Class ICViewLdgr
     Dim misErrors As Microsoft.VisualBasic.VariantType
     Dim mQuery As String
-    Dim TmpQuery As String
     Dim mErrMessage As String
     Dim AlowAdd As Boolean
     Dim AlowEdt As Boolean
@@ -26,7 +25,7 @@ Public Class ICViewLdgr
         mkeycode = CType(msg.WParam.ToInt32(), System.Windows.Forms.Keys)
         Select Case mkeycode
             Case Windows.Forms.Keys.Enter
-                Dim mctrltype As String = Me.ActiveControl.GetType().Name.Trim.ToString.ToUpper
+                Dim mctrltype As String = Me.ActiveControl.GetType().Name.ToUpper
                 If mctrltype = "TextBox".ToUpper Then
                     SendKeys.Send("{tab}")
                     Return True
@@ -57,12 +56,12 @@ Public Class ICViewLdgr
         Me.Text = sMenudesc & " @ " & sCompName & " (" & sUserId & ") Ver. " & ProductVersion
         ' sAccess is read by position. Characters 1 to 4, 6 and 7 are used; only the print flag
         ' (4) affects this form.
-        AlowAdd = CBool(Mid(sAccess, 1, 1) = "1")
-        AlowEdt = CBool(Mid(sAccess, 2, 1) = "1")
-        AlowDel = CBool(Mid(sAccess, 3, 1) = "1")
-        AlowPrnt = CBool(Mid(sAccess, 4, 1) = "1")
-        AlowExport = CBool(Mid(sAccess, 6, 1) = "1")
-        AlowEmail = CBool(Mid(sAccess, 7, 1) = "1")
+        AlowAdd = (Mid(sAccess, 1, 1) = "1")
+        AlowEdt = (Mid(sAccess, 2, 1) = "1")
+        AlowDel = (Mid(sAccess, 3, 1) = "1")
+        AlowPrnt = (Mid(sAccess, 4, 1) = "1")
+        AlowExport = (Mid(sAccess, 6, 1) = "1")
+        AlowEmail = (Mid(sAccess, 7, 1) = "1")
         cmdPrvw.Visible = AlowPrnt
         ' A missing or unreadable date file leaves the current mdatefm and mdateto unchanged.
         On Error Resume Next
@@ -150,7 +149,6 @@ Public Class ICViewLdgr
         File.WriteAllText(sStartupPath & "\parameters\dateto.txt", Format(mdateto, sDtQuery))
         On Error GoTo 0
         If sReportLimitDays <> 0 Then
-            i = 0
             ' This counts days from the from-date to now, inclusive. Example: limit 90 and a
             ' from-date 100 days back gives 101, which is refused.
             i = DateDiff(DateInterval.Day, mdateFm, Now)
@@ -159,7 +157,7 @@ Public Class ICViewLdgr
                 ' When the range is too far back, the from-date moves to the earliest day the limit
                 ' allows, limit - 1 days before now, and the to-date to 30 days after that. Nothing
                 ' is shown until the user presses Show again.
-                mdateFm = CDate(Now).AddDays((sReportLimitDays - 1) * -1)
+                mdateFm = Now.AddDays((sReportLimitDays - 1) * -1)
                 mdateto = DateAdd(DateInterval.Day, 30, mdateFm)
                 MsgBox("Please dont use date beyond { " & Format(mdateFm, sDtFormatMMM) & " } ")
                 datefm.Value = mdateFm
@@ -223,11 +221,7 @@ Public Class ICViewLdgr
     ''' mdateFm and mdateto, not from the pickers.
     ''' </summary>
     Private Sub ShowLedger()
-        Dim dRowHead As DataRow
         Dim dRow As DataRow
-        Dim dcol As DataColumn
-        Dim mIsBold As Boolean
-        Dim dtQuery As String
         Dim dttotal As Double
         Dim dtdramt As Double
         Me.Cursor = Cursors.AppStarting
@@ -344,7 +338,6 @@ Public Class ICViewLdgr
         ' order for each date and branch. The running balance is only as meaningful as this order.
         mQuery = mQuery & "order by dt.vochdate,dt.brancode,dt.seqno,dt.vochtype,dt.vochno "
 
-        dtTable = New DataTable("RptTable")
         dtTable = getdata(dsnCompType, dsnCompStr, mQuery)
         ttrdr.Text = CStr(0)
         ttrcr.Text = CStr(0)
@@ -600,7 +593,6 @@ Public Class ICViewLdgr
             Exit Sub
         End If
         Me.Cursor = Cursors.Default
-        sHtmlData = ""
         sHtmlData = ConvertToHtmlFile()
         Me.Cursor = Cursors.Default
         Dim FrmBrowser As New ShowHTMLRpt
@@ -667,12 +659,8 @@ Public Class ICViewLdgr
         Dim dtQuery As String
         Dim mUserResp As Microsoft.VisualBasic.VariantType
         Dim i As Integer, micnt As Integer, mnoofbrn As Integer
-        Dim dRow As DataRow
-        Dim mNext As Decimal
-        Dim clsamt As Double
         Dim avgcostprc As Decimal
-        Dim mopcostrate As Decimal, mLastpurrate As Double
-        Dim mopcostamnt As Decimal
+        Dim mLastpurrate As Double
         If Len(Trim(itemcdfm.Text)) <= 0 Then
             Exit Sub
         End If
@@ -688,12 +676,11 @@ Public Class ICViewLdgr
         ' These are the shared period dates also read by ShowLedger and the report header. After
         ' this runs, the refresh at the end shows year start to today, even though the date pickers
         ' still show the user's range.
-        mdateFm = CDate(Format(sYearFrom, sDTDefaultFMT).ToString)
-        mdateto = CDate(Format(Now, sDTDefaultFMT).ToString)
+        mdateFm = CDate(Format(sYearFrom, sDTDefaultFMT))
+        mdateto = CDate(Format(Now, sDTDefaultFMT))
         Dim avgqty As Decimal
         Dim avgamt As Decimal
         avgqty = 0.00 : avgamt = 0.00
-        Dim ictranrow As DataRow
         Dim mitemrate As Double
         dtatble = GetItems(itemcdfm.Text)
         For i = 0 To dtatble.Rows.Count - 1
@@ -705,7 +692,6 @@ Public Class ICViewLdgr
             ' "0 / 3" for the first of three items. DoEvents lets the form repaint between items.
             itemcdfm_desc.Text = Trim(Str(i)) & " / " & Trim(Str(dtatble.Rows.Count))
             Application.DoEvents()
-            dtQuery = ""
             ' The item's propcostrate is the last fallback rate when no non-zero average has been
             ' reached yet.
             dtQuery = "select isnull(propcostrate,0) as propcostrate from icitems" & sYearTag & " where itemcode='" & SqlText(mitemcode) & "' "
@@ -726,7 +712,6 @@ Public Class ICViewLdgr
             End If
             Application.DoEvents()
             If avgqty > 0 Then
-                mopcostrate = 0.00 : mopcostamnt = 0.00
                 For mnoofbrn = 0 To dtbranches.Rows.Count - 1
                     If IsDBNull(dtbranches.Rows(mnoofbrn).Item("brancode")) Then
                         Continue For
@@ -1051,7 +1036,6 @@ Public Class ICViewLdgr
     ''' are.
     ''' </summary>
     Private Function ConvertToHtmlFile() As String
-        ConvertToHtmlFile = ""
         Dim sh As New System.Text.StringBuilder
         Dim rowcount As Integer, colcount As Integer
         sh.Append("<html xmlns='http://www.w3.org/1999/xhtml'>")
@@ -1072,12 +1056,6 @@ Public Class ICViewLdgr
         sh.Append("<br />")
         sh.Append("<center><h3>Item : " & itemcdfm.Text & " - " & itemcdfm_desc.Text & "</center></h3>")
         sh.Append("<br />")
-        Dim strColHide1 As String
-        strColHide1 = ""
-        strColHide1 = "ROWID,BRANCODE,VOCHTYPE,VOCHNO,VOCHDATE,LOCACODE,DRQTY,CRQTY,BALQTY"
-        Dim strColHide2 As String
-        strColHide2 = ""
-        strColHide2 = "ROWID,TRANNO,DRQTY,CRQTY,BALQTY"
         sh.Append("<p class='ex1'>")
         sh.Append("<table width='100%' align='center' border='1px' cellpadding='5' cellspacing='0' ")
         sh.Append("style='border: solid 1px blue; font-size: x-small;'>")
