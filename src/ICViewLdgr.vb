@@ -610,7 +610,7 @@ Public Class ICViewLdgr
     End Sub
     Private Sub itemcdfm_desc_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
     End Sub
-    Private Sub CompanyProfileToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExportToExcelToolStripMenuItem.Click
+    Private Sub ExportToExcelToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExportToExcelToolStripMenuItem.Click
         If DataGridView1.Rows.Count <= 0 Then
             MsgBox("No Data Exist to Export!")
             Exit Sub
